@@ -1,0 +1,3 @@
+Public Class ctr_footer
+    Inherits System.Web.UI.UserControl
+End Class
