@@ -5,7 +5,7 @@ Imports System.Web.UI.WebControls
 
 
 Public Module Constantes
-    Public Const _str_Conexion As String = "Data Source=sqlserver01.example;Initial Catalog=Conciliacion_QV;User ID=<db_user>;Password=<db_password>"
+    Public ReadOnly _str_Conexion As String = ConfigurationManager.ConnectionStrings("Conciliacion_QV").ConnectionString
 
 
     Public Const _CountMeses As Integer = 12

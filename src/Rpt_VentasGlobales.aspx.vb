@@ -187,7 +187,7 @@ Public Class ventas_globales
 
             'code no work day exceptions
             Query_fndate = "select * from NOMDB.dbo.ViewCalendarioQV where Fecha = @Fecha"
-            Dim dt_fndate = New SqlDataAdapter(Query_fndate, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+            Dim dt_fndate = New SqlDataAdapter(Query_fndate, _str_Conexion)
             dt_fndate.SelectCommand.Parameters.AddWithValue("@Fecha", CStr(MonthDate))
             Dim dt_table_fndate = New DataTable()
 
@@ -220,7 +220,7 @@ Public Class ventas_globales
         query_cobrados = "select count(*) as dias_cobrados from dbo.Drctva_ventasglobalxdia " &
                             "where MONTH(dt_fecha_venta) = @Mes " &
                             "and (dm_facturado > 0.00 or dm_ingreso > 0.00) "
-        da_cobrados = New SqlDataAdapter(query_cobrados, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        da_cobrados = New SqlDataAdapter(query_cobrados, _str_Conexion)
         da_cobrados.SelectCommand.Parameters.AddWithValue("@Mes", lst_rptMesID.SelectedValue.ToString)
         dt_cobrados = New DataTable
         Try
@@ -333,7 +333,7 @@ Public Class ventas_globales
         Dim dt_ProyMen As DataTable
         Query_ProyMen = "select Count(dm_ingresos) as total from dbo.Drctva_ventasglobalxmes " &
         "where dm_ingresos > 0"
-        da_ProyMen = New SqlDataAdapter(Query_ProyMen, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        da_ProyMen = New SqlDataAdapter(Query_ProyMen, _str_Conexion)
         dt_ProyMen = New DataTable
         Try
             da_ProyMen.Fill(dt_ProyMen)
@@ -506,7 +506,7 @@ Public Class ventas_globales
         Query_vntdiaBsqds = "select dm_facturado, dm_ingreso from dbo.Drctva_ventasglobalxdia " &
         "where dt_fecha_venta = @Fecha"
 
-        dt_vntdia = New SqlDataAdapter(Query_vntdiaBsqds, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dt_vntdia = New SqlDataAdapter(Query_vntdiaBsqds, _str_Conexion)
         dt_vntdia.SelectCommand.Parameters.AddWithValue("@Fecha", f)
         dt_tbl_vntdia = New DataTable
 
@@ -558,7 +558,7 @@ Public Class ventas_globales
         Query_vntdiaBsqds = "select dm_facturado, dm_ingreso from dbo.Drctva_ventasglobalxdia " &
         "where dt_fecha_venta = @Fecha"
 
-        dt_vntdia = New SqlDataAdapter(Query_vntdiaBsqds, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dt_vntdia = New SqlDataAdapter(Query_vntdiaBsqds, _str_Conexion)
         dt_vntdia.SelectCommand.Parameters.AddWithValue("@Fecha", f)
         dt_tbl_vntdia = New DataTable
         'Llenamos el grid
@@ -571,7 +571,7 @@ Public Class ventas_globales
             If dt_tbl_vntdia.Rows.Count > 0 Then
                 Query_vntdiaUpdate = "update dbo.Drctva_ventasglobalxdia set dm_facturado = @Facturado, dm_ingreso = @Ingreso " &
                       "where dt_fecha_venta = @Fecha"
-                Dim dt_updtvntdia = New SqlDataAdapter(Query_vntdiaUpdate, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+                Dim dt_updtvntdia = New SqlDataAdapter(Query_vntdiaUpdate, _str_Conexion)
                 dt_updtvntdia.SelectCommand.Parameters.AddWithValue("@Facturado", Facturado)
                 dt_updtvntdia.SelectCommand.Parameters.AddWithValue("@Ingreso", Ingreso)
                 dt_updtvntdia.SelectCommand.Parameters.AddWithValue("@Fecha", f)
@@ -587,7 +587,7 @@ Public Class ventas_globales
             Else
                 Valid_VentaDia = "insert into dbo.Drctva_ventasglobalxdia(dt_fecha_venta,dm_facturado,dm_ingreso) " &
                 "values(@Fecha,@Facturado,@Ingreso)"
-                Dim dt_validateData = New SqlDataAdapter(Valid_VentaDia, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+                Dim dt_validateData = New SqlDataAdapter(Valid_VentaDia, _str_Conexion)
                 dt_validateData.SelectCommand.Parameters.AddWithValue("@Fecha", f)
                 dt_validateData.SelectCommand.Parameters.AddWithValue("@Facturado", Facturado)
                 dt_validateData.SelectCommand.Parameters.AddWithValue("@Ingreso", Ingreso)
@@ -697,7 +697,7 @@ Public Class ventas_globales
                             "dm_utld_relativoPct = @UtldRelativoPct " &
                             "where str_Mes = @Mes"
 
-            dt_updtvntxmes = New SqlDataAdapter(Query_updtvtmes, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+            dt_updtvntxmes = New SqlDataAdapter(Query_updtvtmes, _str_Conexion)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Facturado", dblFactdoIngresos)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Ingresos", dblGstoAcmldoReal)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@GastosReal", dblGstoRealPpto)
@@ -802,7 +802,7 @@ Public Class ventas_globales
         Query_GstoRl = "select dm_GastosReal from dbo.Drctva_ventasglobalxmes " &
         "where str_Mes = @Mes"
 
-        dt_gstorl = New SqlDataAdapter(Query_GstoRl, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dt_gstorl = New SqlDataAdapter(Query_GstoRl, _str_Conexion)
         dt_gstorl.SelectCommand.Parameters.AddWithValue("@Mes", mesyr)
         dt_gstorl_tbl = New DataTable
 
@@ -832,7 +832,7 @@ Public Class ventas_globales
         Query_GstoRl = "select dm_ingresodeseado_anual from dbo.Drctva_ventasglobalxmes " &
         "where str_Mes = @Mes"
 
-        dt_igdsyears = New SqlDataAdapter(Query_GstoRl, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dt_igdsyears = New SqlDataAdapter(Query_GstoRl, _str_Conexion)
         dt_igdsyears.SelectCommand.Parameters.AddWithValue("@Mes", mesyr)
         dt_tbl_igdsyears = New DataTable
 
@@ -864,7 +864,7 @@ Public Class ventas_globales
         Query_gstoprydoyear = "select dm_gastoprydo_anual from dbo.Drctva_ventasglobalxmes " &
         "where str_Mes = @Mes"
 
-        dt_gstoprydoyear = New SqlDataAdapter(Query_gstoprydoyear, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dt_gstoprydoyear = New SqlDataAdapter(Query_gstoprydoyear, _str_Conexion)
         dt_gstoprydoyear.SelectCommand.Parameters.AddWithValue("@Mes", mesyr)
         dt_tbl_gstoprydoyear = New DataTable
 
@@ -922,7 +922,7 @@ Public Class ventas_globales
         query_cdiacob = "select DAY(dt_fecha_venta) as fecha_day,dm_ingreso from dbo.Drctva_ventasglobalxdia " & _
                         "where MONTH(dt_fecha_venta) = @Mes " & _
                         "and dm_ingreso > 0"
-        dr_daycob = New SqlDataAdapter(query_cdiacob, "Data Source=sqlserver.example;Initial Catalog=Conciliacion_QV;User ID=<user>;Password=<password>")
+        dr_daycob = New SqlDataAdapter(query_cdiacob, _str_Conexion)
         ' A null month becomes an empty string before it is sent.
         dr_daycob.SelectCommand.Parameters.AddWithValue("@Mes", If(parameter1, String.Empty))
         ds_cobdia = New DataSet()
