@@ -944,10 +944,13 @@ Public Class ventas_globales
                 Dim dm_ingreso = Replace(row("dm_ingreso").ToString(), ",", ".")
                 intstring.Append(String.Format("{0},", dm_ingreso))
             Next
-            ' Removes the trailing comma left by the loop before the bracket is closed.
-            intstring.Length -= 1
+            ' Removes the trailing comma left by the loop, when it added any, before the bracket is
+            ' closed: a month without income gives "[]" and "[]".
+            If ds_cobdia.Tables(0).Rows.Count > 0 Then
+                intstring.Length -= 1
+                dblstring.Length -= 1
+            End If
             intstring.Append("]")
-            dblstring.Length -= 1
             dblstring.Append("]")
             lst_String.Add(dblstring.ToString())
             lst_String.Add(intstring.ToString())
