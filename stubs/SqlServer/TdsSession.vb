@@ -161,12 +161,14 @@ Public Class TdsSession
         Done(&HFE, 0, 0)
     End Sub
 
-    ' Name, status (bit 0: OUTPUT), type and value of INTN and NVARCHAR parameters, the types that
-    ' SqlClient sends for this project. PostgreSQL gets each value as text of unknown type and
-    ' reads it as its context needs, as SQL Server converts an nvarchar.
+    ' Name, status (bit 0: OUTPUT, bit 1: no value given), type and value of INTN and NVARCHAR
+    ' parameters, the types that SqlClient sends for this project. PostgreSQL gets each value as
+    ' text of unknown type and reads it as its context needs, as SQL Server converts an nvarchar.
     Private Shared Function ReadParameter(reader As BinaryReader) As NpgsqlParameter
         Dim name = Encoding.Unicode.GetString(reader.ReadBytes(reader.ReadByte() * 2))
-        Dim output = (reader.ReadByte() And 1) = 1
+        Dim status = reader.ReadByte()
+        If (status And 2) = 2 Then Throw New ArgumentException("The parameterized query expects the parameter '" & name & "', which was not supplied.")
+        Dim output = (status And 1) = 1
         Dim type = reader.ReadByte()
         Dim value As Object = DBNull.Value
         If type = &H26 Then
