@@ -1,7 +1,7 @@
 #!/usr/bin/env bash
 # Installs what a new machine lacks, builds, and starts the report: PostgreSQL with db/schema.sql,
 # the SQL Server stand-in (stubs/SqlServer), Xvfb on :99 for the message boxes, Mono's FastCGI
-# server and nginx on 127.0.0.1:8080. `bash start.sh stop` stops what it started.
+# server and nginx on 127.0.0.1:8080. `bash start.sh stop` stops them all.
 set -euo pipefail
 root=$(cd "$(dirname "$0")" && pwd)
 run=$root/.run
@@ -13,11 +13,11 @@ stop() {
     rm -f "$run/$name.pid"
   done
 }
-if [ "${1:-}" = stop ]; then stop; exit 0; fi
+if [ "${1:-}" = stop ]; then stop; pg_ctlcluster 15 main stop 2>/dev/null || true; exit 0; fi
 stop
 
 need=""
-for pair in mono:mono-complete fastcgi-mono-server4:mono-fastcgi-server4 nginx:nginx-light Xvfb:xvfb xdotool:xdotool xdpyinfo:x11-utils; do
+for pair in /usr/lib/postgresql/15/bin/postgres:postgresql mono:mono-complete fastcgi-mono-server4:mono-fastcgi-server4 nginx:nginx-light Xvfb:xvfb xdotool:xdotool xdpyinfo:x11-utils; do
   command -v "${pair%%:*}" >/dev/null || need="$need ${pair#*:}"
 done
 if [ -n "$need" ]; then
@@ -28,7 +28,7 @@ dotnet build "$root/src/RptGlobalesRensalix.vbproj" -nologo -v q
 dotnet build "$root/stubs/SqlServer/SqlServer.vbproj" -nologo -v q -o "$root/stubs/SqlServer/bin"
 
 # PostgreSQL: the role rpt owns the database conciliacion_qv; the schema and data are (re)loaded.
-pg_ctlcluster 15 main start 2>/dev/null || true
+pg_ctlcluster 15 main start >/dev/null 2>&1 || true
 runuser -u postgres -- psql -qtc "SELECT 1 FROM pg_roles WHERE rolname = 'rpt'" | grep -q 1 ||
   runuser -u postgres -- psql -qc "CREATE ROLE rpt LOGIN PASSWORD 'rpt'"
 runuser -u postgres -- psql -qtc "SELECT 1 FROM pg_database WHERE datname = 'conciliacion_qv'" | grep -q 1 ||
@@ -41,9 +41,12 @@ nohup dotnet "$root/stubs/SqlServer/bin/SqlServer.dll" > "$run/stub.log" 2>&1 &
 echo $! > "$run/stub.pid"
 wait_port 1433
 
-nohup Xvfb :99 -screen 0 1024x768x24 > "$run/xvfb.log" 2>&1 &
-echo $! > "$run/xvfb.pid"
-for _ in $(seq 30); do xdpyinfo -display :99 >/dev/null 2>&1 && break; sleep 1; done
+if ! xdpyinfo -display :99 >/dev/null 2>&1; then
+  rm -f /tmp/.X99-lock /tmp/.X11-unix/X99
+  nohup Xvfb :99 -screen 0 1024x768x24 > "$run/xvfb.log" 2>&1 &
+  echo $! > "$run/xvfb.pid"
+  for _ in $(seq 30); do xdpyinfo -display :99 >/dev/null 2>&1 && break; sleep 1; done
+fi
 
 DISPLAY=:99 nohup fastcgi-mono-server4 "/applications=/:$root/src/" /socket=tcp:127.0.0.1:9000 > "$run/fastcgi.log" 2>&1 &
 echo $! > "$run/fastcgi.pid"
