@@ -129,7 +129,7 @@ Public Class TdsSession
     Private Sub Batch(message As Byte())
         Dim reader = SkipHeaders(message)
         Dim sql = Encoding.Unicode.GetString(reader.ReadBytes(message.Length))
-        Execute(sql, New List(Of NpgsqlParameter), New List(Of NpgsqlParameter), &HFD)
+        Execute(sql, New List(Of NpgsqlParameter), New List(Of String), &HFD)
         Done(&HFD, 0, 0)
     End Sub
 
@@ -146,11 +146,12 @@ Public Class TdsSession
             procedure = Encoding.Unicode.GetString(reader.ReadBytes(nameLength * 2))
         End If
         reader.ReadUInt16()
-        Dim parameters As New List(Of NpgsqlParameter), outputs As New List(Of NpgsqlParameter)
+        Dim parameters As New List(Of NpgsqlParameter), outputs As New List(Of String)
         While reader.BaseStream.Position < message.Length
-            Dim parameter = ReadParameter(reader)
+            Dim output As Boolean
+            Dim parameter = ReadParameter(reader, output)
             parameters.Add(parameter)
-            If parameter.Direction = ParameterDirection.Output Then outputs.Add(parameter)
+            If output Then outputs.Add(parameter.ParameterName)
         End While
         If procedure = "sp_executesql" Then
             Execute(CStr(parameters(0).Value), parameters.Skip(2).ToList(), outputs, &HFF)
@@ -164,11 +165,11 @@ Public Class TdsSession
     ' Name, status (bit 0: OUTPUT, bit 1: no value given), type and value of INTN and NVARCHAR
     ' parameters, the types that SqlClient sends for this project. PostgreSQL gets each value as
     ' text of unknown type and reads it as its context needs, as SQL Server converts an nvarchar.
-    Private Shared Function ReadParameter(reader As BinaryReader) As NpgsqlParameter
+    Private Shared Function ReadParameter(reader As BinaryReader, ByRef output As Boolean) As NpgsqlParameter
         Dim name = Encoding.Unicode.GetString(reader.ReadBytes(reader.ReadByte() * 2))
         Dim status = reader.ReadByte()
         If (status And 2) = 2 Then Throw New ArgumentException("The parameterized query expects the parameter '" & name & "', which was not supplied.")
-        Dim output = (status And 1) = 1
+        output = (status And 1) = 1
         Dim type = reader.ReadByte()
         Dim value As Object = DBNull.Value
         If type = &H26 Then
@@ -182,8 +183,7 @@ Public Class TdsSession
         Else
             Throw New NotSupportedException("Parameter type 0x" & type.ToString("X2") & " is not supported.")
         End If
-        Return New NpgsqlParameter(name, NpgsqlDbType.Unknown) With {
-            .Value = value, .Direction = If(output, ParameterDirection.Output, ParameterDirection.Input)}
+        Return New NpgsqlParameter(name, NpgsqlDbType.Unknown) With {.Value = value}
     End Function
 
     ' The T-SQL that this project sends and PostgreSQL reads otherwise: a three-part name in another
@@ -196,11 +196,9 @@ Public Class TdsSession
 
     ' Each result is sent as a result set, or, when the call has OUTPUT parameters, as their
     ' values taken from its row; each ends in a DONE token with its row count.
-    Private Sub Execute(sql As String, parameters As List(Of NpgsqlParameter), outputs As List(Of NpgsqlParameter), doneToken As Byte)
+    Private Sub Execute(sql As String, parameters As List(Of NpgsqlParameter), outputs As List(Of String), doneToken As Byte)
         Using command As New NpgsqlCommand(Translate(sql), _db)
-            For Each parameter In parameters
-                command.Parameters.Add(New NpgsqlParameter(parameter.ParameterName, NpgsqlDbType.Unknown) With {.Value = parameter.Value})
-            Next
+            command.Parameters.AddRange(parameters.ToArray())
             Using reader = command.ExecuteReader()
                 Do
                     Dim count As Long = reader.RecordsAffected
@@ -241,14 +239,14 @@ Public Class TdsSession
 
     ' RETURNVALUE tokens: the OUTPUT parameters by their ordinal and name, each with the value of
     ' the row's column of the same name.
-    Private Function WriteOutputs(reader As NpgsqlDataReader, outputs As List(Of NpgsqlParameter)) As Long
+    Private Function WriteOutputs(reader As NpgsqlDataReader, outputs As List(Of String)) As Long
         reader.Read()
         For ordinal = 0 To outputs.Count - 1
-            Dim column = reader.GetOrdinal(outputs(ordinal).ParameterName.TrimStart("@"c))
+            Dim column = reader.GetOrdinal(outputs(ordinal).TrimStart("@"c))
             Dim value = reader.GetValue(column)
             _w.Write(CByte(&HAC))
             _w.Write(CUShort(ordinal))
-            WriteBVarChar(outputs(ordinal).ParameterName)
+            WriteBVarChar(outputs(ordinal))
             _w.Write(CByte(1))
             _w.Write(0)
             _w.Write(CUShort(1))
