@@ -41,12 +41,15 @@ nohup dotnet "$root/stubs/SqlServer/bin/SqlServer.dll" > "$run/stub.log" 2>&1 &
 echo $! > "$run/stub.pid"
 wait_port 1433
 
+# -noreset: a server that resets when its last client leaves refuses connections meanwhile, and
+# Mono, refused once, shows no message box again until it restarts.
 if ! xdpyinfo -display :99 >/dev/null 2>&1; then
   rm -f /tmp/.X99-lock /tmp/.X11-unix/X99
-  nohup Xvfb :99 -screen 0 1024x768x24 > "$run/xvfb.log" 2>&1 &
+  nohup Xvfb :99 -noreset -screen 0 1024x768x24 > "$run/xvfb.log" 2>&1 &
   echo $! > "$run/xvfb.pid"
   for _ in $(seq 30); do xdpyinfo -display :99 >/dev/null 2>&1 && break; sleep 1; done
 fi
+xdpyinfo -display :99 >/dev/null 2>&1 || { cat "$run/xvfb.log" >&2; echo "no X server on :99" >&2; exit 1; }
 
 DISPLAY=:99 nohup fastcgi-mono-server4 "/applications=/:$root/src/" /socket=tcp:127.0.0.1:9000 > "$run/fastcgi.log" 2>&1 &
 echo $! > "$run/fastcgi.pid"
