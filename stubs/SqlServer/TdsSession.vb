@@ -244,14 +244,15 @@ Public Class TdsSession
         For ordinal = 0 To outputs.Count - 1
             Dim column = reader.GetOrdinal(outputs(ordinal).TrimStart("@"c))
             Dim value = reader.GetValue(column)
+            Dim type = reader.GetFieldType(column), scale = DecimalScale(value)
             _w.Write(CByte(&HAC))
             _w.Write(CUShort(ordinal))
             WriteBVarChar(outputs(ordinal))
             _w.Write(CByte(1))
             _w.Write(0)
             _w.Write(CUShort(1))
-            WriteTypeInfo(reader.GetFieldType(column), DecimalScale(value))
-            WriteValue(reader.GetFieldType(column), DecimalScale(value), value)
+            WriteTypeInfo(type, scale)
+            WriteValue(type, scale, value)
         Next
         Return 1
     End Function
