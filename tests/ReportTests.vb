@@ -93,11 +93,12 @@ Public Class ReportTests
     <Fact>
     Public Sub SaveADaysSale()
         LoadData("")
+        Dim saved = "SELECT dm_facturado, dm_ingreso FROM dbo.Drctva_ventasglobalxdia WHERE dt_fecha_venta = '2017-03-10'"
         Dim page = Post(Open(), "datepickerID", "", "datepickerID", "10/03/2017")
         page = Post(page, "", "", "btn_actvntdiaID", "Guardar", "txt_factdiaID", "1500,5", "txt_ingsodiaID", "1200")
-        Assert.Equal("1500.50|1200.00", Sql("SELECT dm_facturado, dm_ingreso FROM dbo.Drctva_ventasglobalxdia WHERE dt_fecha_venta = '2017-03-10'"))
+        Assert.Equal("1500.50|1200.00", Sql(saved))
         Post(page, "", "", "btn_actvntdiaID", "Guardar", "txt_factdiaID", "1600", "txt_ingsodiaID", "1300,25")
-        Assert.Equal("1600.00|1300.25", Sql("SELECT dm_facturado, dm_ingreso FROM dbo.Drctva_ventasglobalxdia WHERE dt_fecha_venta = '2017-03-10'"))
+        Assert.Equal("1600.00|1300.25", Sql(saved))
     End Sub
 
     <Fact>
