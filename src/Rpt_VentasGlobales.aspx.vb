@@ -194,7 +194,8 @@ Public Class ventas_globales
             'Llenamos el grid
             Try
                 dt_fndate.Fill(dt_table_fndate)
-                If dt_table_fndate.Rows.Count > 0 Then
+                ' A calendar date on a weekend was already counted above.
+                If dt_table_fndate.Rows.Count > 0 And DayofWeek_Number <> vbSunday And DayofWeek_Number <> vbSaturday Then
                     ' Entra al condicional si encuentra disponible datos en fecha de no laboral
                     NoWorkDay = NoWorkDay + 1
                 End If
