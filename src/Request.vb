@@ -79,12 +79,13 @@ Public Class Request
         Dim str_sqlQuery As String = Nothing, Sqld As SqlDataAdapter, Dt_Albvta As DataTable
         Dim Dt_AlbvtaF As DataTable
 
-        ' Month-to-date: id_vntagbmes < intmes + 1 keeps months 1 through intmes, e.g. intmes = 3
-        ' keeps ids 1, 2 and 3. relativo is (income - actual expense) / income * 100, e.g. income
-        ' 200 and expense 150 give 25.
-        str_sqlQuery = "select 'Totales' as lbl_total, SUM(dm_facturado) as facturado, SUM(dm_ingresos) as ingresos, SUM(dm_GastosReal) as gastoreal, SUM(dm_gastoppto) as gastoppto, SUM(dm_utld_absoluto) as utlabsoluto, ((SUM(dm_ingresos)) - (SUM(dm_GastosReal))) / (SUM(dm_ingresos)) * 100 as relativo from dbo.Drctva_ventasglobalxmes where int_year = 2017 and id_vntagbmes < " & intmes + 1
+        ' Month-to-date of the current year: id_vntagbmes < intmes + 1 keeps months 1 through
+        ' intmes, e.g. intmes = 3 keeps ids 1, 2 and 3. relativo is (income - actual expense) /
+        ' income * 100, e.g. income 200 and expense 150 give 25.
+        str_sqlQuery = "select 'Totales' as lbl_total, SUM(dm_facturado) as facturado, SUM(dm_ingresos) as ingresos, SUM(dm_GastosReal) as gastoreal, SUM(dm_gastoppto) as gastoppto, SUM(dm_utld_absoluto) as utlabsoluto, ((SUM(dm_ingresos)) - (SUM(dm_GastosReal))) / (SUM(dm_ingresos)) * 100 as relativo from dbo.Drctva_ventasglobalxmes where int_year = @year and id_vntagbmes < " & intmes + 1
 
         Sqld = New SqlDataAdapter(str_sqlQuery, _str_Conexion)
+        Sqld.SelectCommand.Parameters.AddWithValue("@year", Now.Year)
         Dt_Albvta = New DataTable
 
         Try
@@ -115,11 +116,12 @@ Public Class Request
         Dim Dt_AlbvtaF As DataTable
 
         str_sqlQuery = "select SUM(dm_facturado) as total_facturado, SUM(dm_ingreso) as total_ingreso from dbo.Drctva_ventasglobalxdia " &
-                       "where MONTH(dt_fecha_venta) = @mes"
+                       "where MONTH(dt_fecha_venta) = @mes and YEAR(dt_fecha_venta) = @year"
 
         Sqld = New SqlDataAdapter(str_sqlQuery, _str_Conexion)
         ' A missing month is sent as an empty string instead of NULL.
         Sqld.SelectCommand.Parameters.AddWithValue("@mes", If(str_mes, ""))
+        Sqld.SelectCommand.Parameters.AddWithValue("@year", Now.Year)
         Dt_Albvta = New DataTable
 
         Try
@@ -222,17 +224,19 @@ Public Class Request
     End Function
 
     ''' <summary>
-    ''' The month arrives as a string and goes to the query as a parameter, ordered by sale date.
+    ''' The month arrives as a string and goes to the query as a parameter, with the current year,
+    ''' ordered by sale date.
     ''' </summary>
     Public Function Grid_VentasxDia(ByVal int_mes As String) As DataTable
         Dim str_sqlQuery As String = Nothing, Sqld As SqlDataAdapter, Dt_Albvta, Dt_AlbvtaF As DataTable
 
         str_sqlQuery = "SELECT * FROM dbo.Drctva_ventasglobalxdia " &
-                       "WHERE MONTH(dt_fecha_venta) = @mes" & " ORDER BY dt_fecha_venta ASC"
+                       "WHERE MONTH(dt_fecha_venta) = @mes AND YEAR(dt_fecha_venta) = @year" & " ORDER BY dt_fecha_venta ASC"
 
         Sqld = New SqlDataAdapter(str_sqlQuery, _str_Conexion)
         ' A missing month is sent as an empty string instead of NULL.
         Sqld.SelectCommand.Parameters.AddWithValue("@mes", If(int_mes, ""))
+        Sqld.SelectCommand.Parameters.AddWithValue("@year", Now.Year)
         Dt_Albvta = New DataTable
 
         Try

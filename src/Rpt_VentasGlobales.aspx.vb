@@ -175,10 +175,10 @@ Public Class ventas_globales
         Dim DayHabil As Integer = 0
         Dim Query_fndate As String = Nothing
 
-        days = DateTime.DaysInMonth(2017, CInt(lst_rptMesID.SelectedValue.ToString()))
+        days = DateTime.DaysInMonth(Now.Year, CInt(lst_rptMesID.SelectedValue.ToString()))
 
         For i = 1 To days
-            MonthDate = CDate("2017" & "." & lst_rptMesID.SelectedValue.ToString() & "." & i) ' formatear el index
+            MonthDate = CDate(Now.Year & "." & lst_rptMesID.SelectedValue.ToString() & "." & i) ' formatear el index
 
             DayofWeek_Number = Weekday(MonthDate)
             If DayofWeek_Number = vbSunday Or DayofWeek_Number = vbSaturday Then ' si es domingo 1(vbsunday), si es sabado 7(vbSaturday)
@@ -219,10 +219,11 @@ Public Class ventas_globales
 
         ' A day counts as collected when either its billed or its collected amount is above zero.
         query_cobrados = "select count(*) as dias_cobrados from dbo.Drctva_ventasglobalxdia " &
-                            "where MONTH(dt_fecha_venta) = @Mes " &
+                            "where MONTH(dt_fecha_venta) = @Mes and YEAR(dt_fecha_venta) = @Year " &
                             "and (dm_facturado > 0.00 or dm_ingreso > 0.00) "
         da_cobrados = New SqlDataAdapter(query_cobrados, _str_Conexion)
         da_cobrados.SelectCommand.Parameters.AddWithValue("@Mes", lst_rptMesID.SelectedValue.ToString)
+        da_cobrados.SelectCommand.Parameters.AddWithValue("@Year", Now.Year)
         dt_cobrados = New DataTable
         Try
             da_cobrados.Fill(dt_cobrados)
@@ -921,11 +922,12 @@ Public Class ventas_globales
         Dim lst_String As New List(Of String)
         Dim query_cdiacob As String = Nothing
         query_cdiacob = "select DAY(dt_fecha_venta) as fecha_day,dm_ingreso from dbo.Drctva_ventasglobalxdia " & _
-                        "where MONTH(dt_fecha_venta) = @Mes " & _
+                        "where MONTH(dt_fecha_venta) = @Mes and YEAR(dt_fecha_venta) = @Year " & _
                         "and dm_ingreso > 0"
         dr_daycob = New SqlDataAdapter(query_cdiacob, _str_Conexion)
         ' A null month becomes an empty string before it is sent.
         dr_daycob.SelectCommand.Parameters.AddWithValue("@Mes", If(parameter1, String.Empty))
+        dr_daycob.SelectCommand.Parameters.AddWithValue("@Year", Now.Year)
         ds_cobdia = New DataSet()
 
 

@@ -1,2 +1,2 @@
 <%@ Control Language="C#" AutoEventWireup="false" CodeBehind="ctr_sidebar_right.ascx.vb" Inherits="Rpt_GlobalesRensalix.ctr_sidebar_right" %>
-<aside>Cifras en pesos, año 2017.</aside>
+<aside>Cifras en pesos.</aside>

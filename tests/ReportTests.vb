@@ -3,10 +3,12 @@
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 Public Class ReportTests
-    ' 20 days of March 2017, 5000 billed and 4000 collected each; March has 22 working days (31
-    ' days, 8 on weekends, 20 March in the calendar).
-    Private Const MarchSales As String =
-        "INSERT INTO dbo.Drctva_ventasglobalxdia SELECT d, 5000, 4000 FROM generate_series('2017-03-01'::date, '2017-03-20', '1 day') d;"
+    ' 20 days of this year's March, 5000 billed and 4000 collected each; March has 20 working days,
+    ' as the calendar holds every weekday after the twentieth.
+    Private Shared ReadOnly MarchSales As String =
+        $"INSERT INTO dbo.Drctva_ventasglobalxdia SELECT d, 5000, 4000 FROM generate_series('{Now.Year}-03-01'::date, '{Now.Year}-03-20', '1 day') d; " &
+        $"DELETE FROM nomdb.ViewCalendarioQV; INSERT INTO nomdb.ViewCalendarioQV SELECT d, 'x' FROM generate_series('{Now.Year}-03-01'::date, '{Now.Year}-03-31', '1 day') d " &
+        "WHERE extract(isodow FROM d) < 6 ORDER BY d OFFSET 20;"
     ' Three months with 100000 of income each: 100000 a month, 1200000 a year projected.
     Private Const ThreeMonthsIncome As String =
         "UPDATE dbo.Drctva_ventasglobalxmes SET dm_ingresos = CASE WHEN id_vntagbmes <= 3 THEN 100000 ELSE 0 END;"
@@ -20,9 +22,10 @@ Public Class ReportTests
     <Fact>
     Public Sub OpenTheReport()
         Dim month = Today.Month
+        ' Two sales this month, and one in the same month last year, which is not this month's.
         LoadData(String.Format("DELETE FROM dbo.Drctva_ventasglobalxdia; INSERT INTO dbo.Drctva_ventasglobalxdia VALUES " &
-                               "('2017-{0}-02', 3000, 2000), ('2017-{0}-03', 5000, 4000); " &
-                               "UPDATE dbo.Drctva_ventasglobalxmes SET dm_GastosReal = 1234.5 WHERE id_vntagbmes = {0};", month))
+                               "('{1}-{0}-02', 3000, 2000), ('{1}-{0}-03', 5000, 4000), ('{2}-{0}-03', 7000, 7000); " &
+                               "UPDATE dbo.Drctva_ventasglobalxmes SET dm_GastosReal = 1234.5 WHERE id_vntagbmes = {0};", month, Now.Year, Now.Year - 1))
         Dim page = Open()
         Dim fields = FormFields(page)
         Assert.Equal("Día: " & Today.ToString("dd/MM/yyyy"), Text(page, "lbl_formfechaID"))
@@ -45,13 +48,13 @@ Public Class ReportTests
         Dim page = OpenMarch()
         Assert.Equal("Marzo - " & Now.Year, Text(page, "lbl_Mes_Year_TotalID"))
         Assert.Equal(20, Rows(page, "GrdVw_VentaxdiaID").Count)
-        Assert.Equal("22", Text(page, "sp_diashblsID"))
+        Assert.Equal("20", Text(page, "sp_diashblsID"))
         Assert.Equal("20", Text(page, "sp_diasingrsID"))
         Assert.Equal("100000,00", Text(page, "sp_TotalFactdoID"))
         Assert.Equal("5000,00", Text(page, "sp_PmdioFactdoID"))
         Assert.Equal("4000,00", Text(page, "sp_PmdioIngsoID"))
-        Assert.Equal("110000,00", Text(page, "sp_ProycnFactdoID"))
-        Assert.Equal("88000,00", Text(page, "sp_ProycnIngsoID"))
+        Assert.Equal("100000,00", Text(page, "sp_ProycnFactdoID"))
+        Assert.Equal("80000,00", Text(page, "sp_ProycnIngsoID"))
         Assert.Equal("22000,00", FormFields(page)("txt_Gasto_RealID"))
     End Sub
 
@@ -78,7 +81,7 @@ Public Class ReportTests
         Dim page = Post(OpenMarch(), "txt_Gasto_RealID", "", "txt_Gasto_RealID", "8000")
         Assert.Equal("8000", FormFields(page)("txt_Gasto_RealID"))
         Dim july = Rows(Post(page, "Grdvw_ventasglblxmesID", "btn_view$6"), "Grdvw_ventasglblxmesID")(6)
-        Assert.Equal({"Julio", "8000,00", "80000,00"}, {july(2), july(5), july(7)})
+        Assert.Equal({"Julio", "8000,00", "72000,00"}, {july(2), july(5), july(7)})
     End Sub
 
     <Fact>
@@ -104,17 +107,18 @@ Public Class ReportTests
     <Fact>
     Public Sub CalculateAndSaveAMonthRow()
         Dim page = Post(OpenMarch(), "Grdvw_ventasglblxmesID", "btn_calcular$2")
-        ' Billed 110000 × 0.90, income 88000, expense 22000, remaining budget (9000000 − 3750000
-        ' approved in the five closed months) / 12, profit 66000, 75 %.
-        Assert.Equal("99000.00|88000.00|22000.00|437500.00|66000.00|75.00",
-                     Sql("SELECT dm_facturado, dm_ingresos, dm_GastosReal, dm_Gastoppto, dm_utld_absoluto, dm_utld_relativoPct FROM dbo.Drctva_ventasglobalxmes WHERE id_vntagbmes = 3"))
-        Assert.Equal("99000,00", Rows(page, "Grdvw_ventasglblxmesID")(2)(3))
+        ' Billed 100000 × 0.90, income 80000, expense 22000, remaining budget (9000000 − 3750000
+        ' approved in the five closed months) / 12, profit 58000, 72.5 %.
+        Dim saved = "SELECT dm_facturado, dm_ingresos, dm_GastosReal, dm_Gastoppto, dm_utld_absoluto, dm_utld_relativoPct FROM dbo.Drctva_ventasglobalxmes WHERE id_vntagbmes = 3"
+        Assert.Equal("90000.00|80000.00|22000.00|437500.00|58000.00|72.50", Sql(saved))
+        Assert.Equal("90000,00", Rows(page, "Grdvw_ventasglblxmesID")(2)(3))
+
     End Sub
 
     <Fact>
     Public Sub QuickViewOfAMonthRow()
         Dim march = Rows(Post(OpenMarch(), "Grdvw_ventasglblxmesID", "btn_view$2"), "Grdvw_ventasglblxmesID")(2)
-        Assert.Equal({"99.000,00", "88000,00", "22000,00", "437.500,00", "66000,00", "75,00"}, march.Skip(3).Take(6))
+        Assert.Equal({"90.000,00", "80000,00", "22000,00", "437.500,00", "58000,00", "72,50"}, march.Skip(3).Take(6))
         Assert.Equal("1120000.00", Sql("SELECT dm_facturado FROM dbo.Drctva_ventasglobalxmes WHERE id_vntagbmes = 3"))
     End Sub
 
@@ -132,7 +136,8 @@ Public Class ReportTests
 
     <Fact>
     Public Sub DailyIncomeChart()
-        LoadData("INSERT INTO dbo.Drctva_ventasglobalxdia VALUES ('2017-03-02', 100, 1500.5), ('2017-03-03', 100, 0), ('2017-03-07', 100, 200);")
+        ' The sale of last year's March is not in this March's chart.
+        LoadData($"INSERT INTO dbo.Drctva_ventasglobalxdia VALUES ('{Now.Year}-03-02', 100, 1500.5), ('{Now.Year}-03-03', 100, 0), ('{Now.Year}-03-07', 100, 200), ('{Now.Year - 1}-03-05', 100, 300);")
         Assert.Equal({"['2','7']", "[1500.50,200.00]"}, ChartData("3"))
         Assert.Equal({"[]", "[]"}, ChartData("4"))
     End Sub
@@ -141,9 +146,12 @@ Public Class ReportTests
 
     <Fact>
     Public Sub WorkingDaysAreTheDaysLessWeekendsAndCalendarDates()
-        ' February 2017: 28 days, 8 on weekends, two weekdays in the calendar.
-        LoadData("INSERT INTO nomdb.ViewCalendarioQV VALUES ('2017-02-06', 'a'), ('2017-02-14', 'b');")
-        Assert.Equal("18", Text(Post(Open(), "lst_rptMesID", "", "lst_rptMesID", "2"), "sp_diashblsID"))
+        ' This year's March, with its first Wednesday in the calendar, and its first Saturday, which
+        ' is counted once.
+        Dim weekdays = CInt(Sql($"SELECT count(*) FROM generate_series('{Now.Year}-03-01'::date, '{Now.Year}-03-31', '1 day') d WHERE extract(isodow FROM d) < 6"))
+        LoadData($"DELETE FROM nomdb.ViewCalendarioQV; INSERT INTO nomdb.ViewCalendarioQV SELECT d, 'x' FROM generate_series('{Now.Year}-03-01'::date, '{Now.Year}-03-07', '1 day') d " &
+                 "WHERE extract(isodow FROM d) IN (3, 6);")
+        Assert.Equal((weekdays - 1).ToString(), Text(Post(Open(), "lst_rptMesID", "", "lst_rptMesID", "3"), "sp_diashblsID"))
     End Sub
 
     <Fact>

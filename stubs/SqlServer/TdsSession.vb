@@ -188,10 +188,10 @@ Public Class TdsSession
 
     ' The T-SQL that this project sends and PostgreSQL reads otherwise: a three-part name in another
     ' database (NOMDB.dbo.ViewCalendarioQV is the table ViewCalendarioQV in the schema nomdb), and
-    ' MONTH() and DAY().
+    ' YEAR(), MONTH() and DAY().
     Private Shared Function Translate(sql As String) As String
         sql = Regex.Replace(sql, "\b(\w+)\.dbo\.", "$1.")
-        Return Regex.Replace(sql, "\b(MONTH|DAY)\(([^()]*)\)", "CAST(date_part('$1', $2) AS int)", RegexOptions.IgnoreCase)
+        Return Regex.Replace(sql, "\b(YEAR|MONTH|DAY)\(([^()]*)\)", "CAST(date_part('$1', $2) AS int)", RegexOptions.IgnoreCase)
     End Function
 
     ' Each result is sent as a result set, or, when the call has OUTPUT parameters, as their
