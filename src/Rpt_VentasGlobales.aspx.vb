@@ -18,6 +18,8 @@ Public Class ventas_globales
     ''' </summary>
     Protected Sub Page_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.Load
         If IsPostBack Then
+            ' The placeholder is not a month: choosing it brings back the current month.
+            If lst_rptMesID.SelectedIndex = 0 Then lst_rptMesID.SelectedValue = Today.Month()
             CargaVariables()
         Else
             lbl_formfechaID.InnerText = "Día: " & Today.Date

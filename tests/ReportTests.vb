@@ -56,6 +56,9 @@ Public Class ReportTests
         Assert.Equal("100000,00", Text(page, "sp_ProycnFactdoID"))
         Assert.Equal("80000,00", Text(page, "sp_ProycnIngsoID"))
         Assert.Equal("22000,00", FormFields(page)("txt_Gasto_RealID"))
+        ' The placeholder is not a month: choosing it brings back the current month.
+        page = Post(page, "lst_rptMesID", "", "lst_rptMesID", "Seleccione un Mes")
+        Assert.Equal(Today.Month.ToString(), FormFields(page)("lst_rptMesID"))
     End Sub
 
     <Fact>
