@@ -81,8 +81,8 @@ Public Class Request
 
         ' Month-to-date of the current year: id_vntagbmes < intmes + 1 keeps months 1 through
         ' intmes, e.g. intmes = 3 keeps ids 1, 2 and 3. relativo is (income - actual expense) /
-        ' income * 100, e.g. income 200 and expense 150 give 25.
-        str_sqlQuery = "select 'Totales' as lbl_total, SUM(dm_facturado) as facturado, SUM(dm_ingresos) as ingresos, SUM(dm_GastosReal) as gastoreal, SUM(dm_gastoppto) as gastoppto, SUM(dm_utld_absoluto) as utlabsoluto, ((SUM(dm_ingresos)) - (SUM(dm_GastosReal))) / (SUM(dm_ingresos)) * 100 as relativo from dbo.Drctva_ventasglobalxmes where int_year = @year and id_vntagbmes < " & intmes + 1
+        ' income * 100, e.g. income 200 and expense 150 give 25; it is NULL while income is 0.
+        str_sqlQuery = "select 'Totales' as lbl_total, SUM(dm_facturado) as facturado, SUM(dm_ingresos) as ingresos, SUM(dm_GastosReal) as gastoreal, SUM(dm_gastoppto) as gastoppto, SUM(dm_utld_absoluto) as utlabsoluto, ((SUM(dm_ingresos)) - (SUM(dm_GastosReal))) / NULLIF(SUM(dm_ingresos), 0) * 100 as relativo from dbo.Drctva_ventasglobalxmes where int_year = @year and id_vntagbmes < " & intmes + 1
 
         Sqld = New SqlDataAdapter(str_sqlQuery, _str_Conexion)
         Sqld.SelectCommand.Parameters.AddWithValue("@year", Now.Year)

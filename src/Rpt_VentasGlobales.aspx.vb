@@ -349,9 +349,8 @@ Public Class ventas_globales
         Catch ex As Exception
 
         End Try
-        ' At least one month with dm_ingresos > 0 is needed. Otherwise the divisor is 0 and
-        ' Decimal.Divide throws, and there is no catch in this method.
-        ProyMen = Decimal.Divide(Decimal.Round(CDec(Grdvw_Total_vntsglblxmesID.Rows(0).Cells(2).Text), 2), TotalRowsxGrid)
+        ' Without a month with dm_ingresos > 0, the projections stay 0.
+        If TotalRowsxGrid > 0 Then ProyMen = Decimal.Divide(Decimal.Round(CDec(Grdvw_Total_vntsglblxmesID.Rows(0).Cells(2).Text), 2), TotalRowsxGrid)
         ProyMen = Decimal.Round(ProyMen)
 
         'Ingresos Proyectado Anual
@@ -367,15 +366,15 @@ Public Class ventas_globales
 
 
         ' Deviation = (annual projection − desired income) / annual projection × 100. For example,
-        ' 1200000 against a desired 1000000 gives 16.67.
-        sp_desviacionID.InnerText = Format(Decimal.Multiply(Decimal.Divide(Decimal.Subtract(ProyAny, txt_ingreso_dsdoyearID.Text), ProyAny), 100), "##,##0.00")
+        ' 1200000 against a desired 1000000 gives 16.67. Without a projection it is 0.
+        sp_desviacionID.InnerText = Format(If(ProyAny > 0, Decimal.Multiply(Decimal.Divide(Decimal.Subtract(ProyAny, txt_ingreso_dsdoyearID.Text), ProyAny), 100), 0), "##,##0.00")
 
     End Sub
 
     ''' <summary>
-    ''' Every margin here is (income − expense) / income × 100. For example, income 500000 and
-    ''' expense 400000 give 20.00. The income values come from span text set by
-    ''' LlenarIngresos_VentasGlobalxMes, so that step must run first.
+    ''' Every margin here is (income − expense) / income × 100, and 0 while the income is 0. For
+    ''' example, income 500000 and expense 400000 give 20.00. The income values come from span
+    ''' text set by LlenarIngresos_VentasGlobalxMes, so that step must run first.
     ''' </summary>
     Public Sub LlenarGastos_VentasGlobalxMes()
         'inicio Gasto Acumulado Real
@@ -386,7 +385,7 @@ Public Class ventas_globales
         sp_GastoRlAcmldoID.InnerText = GstoAcmldoReal
 
         'Gasto Acumulado Real Utilidad
-        UtlidadReal = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsoprymesID.InnerText, sp_GastoRlAcmldoID.InnerText), sp_ingsoprymesID.InnerText), 100)
+        If CDec(sp_ingsoprymesID.InnerText) <> 0 Then UtlidadReal = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsoprymesID.InnerText, sp_GastoRlAcmldoID.InnerText), sp_ingsoprymesID.InnerText), 100)
         sp_GastoRlAcmldo_UtldID.InnerText = Format(UtlidadReal, "##,##0.00")
         'fin Gasto Acumulado Real
 
@@ -396,14 +395,14 @@ Public Class ventas_globales
         Dim UtilidadPrydo_yr As Decimal = 0.00
         ' The value named as desired annual income is read from the projected-expense input.
         Ingreso_Deseado_Aanual = txt_GastoPrydo_yearID.Value
-        UtilidadPrydo_yr = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, Ingreso_Deseado_Aanual), sp_ingsopryanualID.InnerText), 100)
+        If CDec(sp_ingsopryanualID.InnerText) <> 0 Then UtilidadPrydo_yr = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, Ingreso_Deseado_Aanual), sp_ingsopryanualID.InnerText), 100)
         sp_GastoPrydo_UtldID.InnerText = Format(UtilidadPrydo_yr, "##,##0.00")
         'fin Gasto proyectado al año
 
         'inicio Gasto Proyectado Aporte Deseado
         Dim Aporte_Deseado As Decimal = 0.00
         Dim UtilidadDeseada As Decimal = 0.00
-        UtilidadDeseada = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, txt_GastoApdo_IncmtoApdoID.Value), sp_ingsopryanualID.InnerText), 100)
+        If CDec(sp_ingsopryanualID.InnerText) <> 0 Then UtilidadDeseada = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, txt_GastoApdo_IncmtoApdoID.Value), sp_ingsopryanualID.InnerText), 100)
         sp_GastoApdo_IncmtoApdo_UtldID.InnerText = UtilidadDeseada
         'fin Gasto Proyectado Aporte Deseado
 
@@ -416,7 +415,7 @@ Public Class ventas_globales
         sp_GastoIncmtoxApbarID.InnerText = IncProyctoApDeseado
 
         'Gasto Ingreso Proyectodo Aporte Deseado Utilidad
-        Utilidad_IncProyctoApDeseado = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, IncProyctoApDeseado), sp_ingsopryanualID.InnerText), 100)
+        If CDec(sp_ingsopryanualID.InnerText) <> 0 Then Utilidad_IncProyctoApDeseado = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, IncProyctoApDeseado), sp_ingsopryanualID.InnerText), 100)
         sp_GastoIncmtoxApbar_UtldID.InnerText = Format(Utilidad_IncProyctoApDeseado, "##,##0.00")
         'fin Gasto Ingreso Proyectado Aporte Deseado
 

@@ -67,6 +67,10 @@ Public Class ReportTests
         Dim page = Post(Open(), "txt_ingreso_dsdoyearID", "", "txt_ingreso_dsdoyearID", "1000000")
         Assert.Equal("1200000", Text(page, "sp_ingsopryanualID"))
         Assert.Equal("16,67", Text(page, "sp_desviacionID"))
+        ' No month has income yet: there is no projection, and no deviation from it.
+        LoadData("UPDATE dbo.Drctva_ventasglobalxmes SET dm_ingresos = 0;")
+        page = Post(Open(), "txt_ingreso_dsdoyearID", "", "txt_ingreso_dsdoyearID", "1000000")
+        Assert.Equal({"0", "0,00"}, {Text(page, "sp_ingsopryanualID"), Text(page, "sp_desviacionID")})
     End Sub
 
     <Fact>
