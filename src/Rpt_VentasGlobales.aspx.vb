@@ -232,9 +232,8 @@ Public Class ventas_globales
             If dt_cobrados.Rows(0).Item(0).ToString <> "" Then
                 dias = dt_cobrados.Rows(0).Item(0)
             End If
-            ' This is the divisor for the daily averages. When it is 0, the division in
-            ' LlenarTotal_VentasGlobalxDia throws, and its empty catch leaves the average and
-            ' projection spans unchanged.
+            ' This is the divisor for the daily averages. When it is 0, LlenarTotal_VentasGlobalxDia
+            ' shows averages and projections of 0.
             sp_diasingrsID.InnerText = dias
         Catch ex As Exception
 
@@ -302,11 +301,11 @@ Public Class ventas_globales
                 sp_TotalIngsoID.InnerText = TotalIngs.ToString
 
                 'Total de factura de venta del día
-                TotalFact_PromDia = (TotalFact / CInt(sp_diasingrsID.InnerText))
+                If CInt(sp_diasingrsID.InnerText) > 0 Then TotalFact_PromDia = (TotalFact / CInt(sp_diasingrsID.InnerText))
                 sp_PmdioFactdoID.InnerText = Decimal.Round(TotalFact_PromDia, 2)
 
                 'Total de factura de ingreso del día
-                TotalIngs_PromDia = (TotalIngs / CInt(sp_diasingrsID.InnerText))
+                If CInt(sp_diasingrsID.InnerText) > 0 Then TotalIngs_PromDia = (TotalIngs / CInt(sp_diasingrsID.InnerText))
                 sp_PmdioIngsoID.InnerText = Decimal.Round(TotalIngs_PromDia, 2)
 
                 'Proyectado con Factura (#DiasLaboral * Prom_dia)
@@ -667,7 +666,7 @@ Public Class ventas_globales
             Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = GastoIcnmtoProyctoApdeseado
 
             'Columna 7 Utilidad Relativa    Campo = dm_utld_relativoPct
-            UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
+            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
             Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadAnualxMpycion, "##,##0.00")
 
             ' Each cell is parsed as Decimal and turned back into text with dots. These variables
@@ -781,7 +780,7 @@ Public Class ventas_globales
             Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = GastoIcnmtoProyctoApdeseado
 
             'Columna 7 Utilidad Relativa    Campo = dm_utld_relativoPct
-            UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
+            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
             Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadAnualxMpycion, "##,##0.00")
         Else
             MsgBox("Error Consulte al departamento de sistema.")

@@ -119,7 +119,9 @@ Public Class ReportTests
         Dim saved = "SELECT dm_facturado, dm_ingresos, dm_GastosReal, dm_Gastoppto, dm_utld_absoluto, dm_utld_relativoPct FROM dbo.Drctva_ventasglobalxmes WHERE id_vntagbmes = 3"
         Assert.Equal("90000.00|80000.00|22000.00|437500.00|58000.00|72.50", Sql(saved))
         Assert.Equal("90000,00", Rows(page, "Grdvw_ventasglblxmesID")(2)(3))
-
+        ' April has no collected days: its projections are 0, and so is what is saved from them.
+        Post(Post(page, "lst_rptMesID", "", "lst_rptMesID", "4"), "Grdvw_ventasglblxmesID", "btn_calcular$2")
+        Assert.StartsWith("0.00|0.00|", Sql(saved))
     End Sub
 
     <Fact>
