@@ -653,7 +653,7 @@ Public Class ventas_globales
             Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text = GstoRealPpto
 
             'Columna 5 Gasto Proyectado    Campo = dm_gastoprydo_anual y sp_PmdioRestPptoID
-            If Grdvw_ventasglblxmesID.Rows(index).Cells(8).Text = "Res. Contable" Then
+            If RTrim(Grdvw_ventasglblxmesID.Rows(index).Cells(8).Text) = "Res. Contable" Then
                 GastoPptoApdroxMpycion = Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text
                 Grdvw_ventasglblxmesID.Rows(index).Cells(5).Text = GastoPptoApdroxMpycion
             Else
@@ -767,7 +767,7 @@ Public Class ventas_globales
             Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text = GstoRealPpto
 
             'Columna 5 Gasto Proyectado    Campo = dm_gastoprydo_anual y sp_PmdioRestPptoID
-            If Grdvw_ventasglblxmesID.Rows(index).Cells(8).Text = "Res. Contable" Then
+            If RTrim(Grdvw_ventasglblxmesID.Rows(index).Cells(8).Text) = "Res. Contable" Then
                 GastoPptoApdroxMpycion = Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text
                 Grdvw_ventasglblxmesID.Rows(index).Cells(5).Text = GastoPptoApdroxMpycion
             Else
