@@ -356,7 +356,7 @@ Public Class ventas_globales
         'Mensual proyectado por 12s
         Dim ProyAny As Decimal = 0.00
         If ProyMen > 0 Then
-            ProyAny = ProyMen * 12
+            ProyAny = ProyMen * _CountMeses
         End If
         ' This span shows the grid total, not ProyMen. LlenarGastos uses this text as the income
         ' base for the real profit.
@@ -465,7 +465,7 @@ Public Class ventas_globales
 
         ' sp_MesesContID must hold an integer below 12. At 12 the divisor is 0 and the division
         ' throws.
-        PmdioRestPpto = Decimal.Divide(Decimal.Subtract(sp_GastoIncmtoxApbarID.InnerText, GastoPptoAprbdo), (12 - CInt(sp_MesesContID.InnerText)))
+        PmdioRestPpto = Decimal.Divide(Decimal.Subtract(sp_GastoIncmtoxApbarID.InnerText, GastoPptoAprbdo), (_CountMeses - CInt(sp_MesesContID.InnerText)))
         sp_PmdioRestPptoID.InnerText = Format(PmdioRestPpto, "##,##0.00")
 
     End Sub
