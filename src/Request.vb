@@ -1,5 +1,4 @@
 Imports System.Data.SqlClient
-Imports System.Web.UI.WebControls
 
 
 
@@ -11,9 +10,6 @@ Public Module Constantes
     Public Const _CountMeses As Integer = 12
 End Module
 Public Class Request
-    Public Sub New()
-
-    End Sub
     ''' <summary>
     ''' Returns Nothing for an empty result or any error, never an empty table, so callers must
     ''' check for Nothing.
@@ -74,7 +70,7 @@ Public Class Request
         Return Dt_AlbvtaF
     End Function
 
-    Public Function Total_VentasGlobalxMes(intmes As Integer)
+    Public Function Total_VentasGlobalxMes(intmes As Integer) As DataTable
 
         Dim str_sqlQuery As String = Nothing, Sqld As SqlDataAdapter, Dt_Albvta As DataTable
         Dim Dt_AlbvtaF As DataTable
@@ -110,7 +106,7 @@ Public Class Request
     End Function
 
 
-    Public Function Total_VentasGlobalxDia(Optional str_mes As String = Nothing)
+    Public Function Total_VentasGlobalxDia(Optional str_mes As String = Nothing) As DataTable
 
         Dim str_sqlQuery As String = Nothing, Sqld As SqlDataAdapter, Dt_Albvta As DataTable
         Dim Dt_AlbvtaF As DataTable
@@ -153,7 +149,6 @@ Public Class Request
 
         Dim str_sqlQuery As String, Sqld As SqlDataAdapter, Dt_Albvta As DataTable
         Dim dm_gastoppto As Decimal = 0.0
-        str_sqlQuery = Nothing
 
         ' Only months with status 'Res. Contable' count toward the approved budget.
         str_sqlQuery = "select SUM(dm_Gastoppto) as TotalGstPpto from dbo.Drctva_ventasglobalxmes where str_estatus = 'Res. Contable'"
@@ -182,12 +177,11 @@ Public Class Request
 
     End Function
 
-    Public Function Actualizar_VentaGlobal_EstatusRegistro(ByVal str_mes As String)
+    Public Function Actualizar_VentaGlobal_EstatusRegistro(ByVal str_mes As String) As Integer
 
         Dim intResult As Integer = 0
 
         Dim Sqlcmd As SqlCommand
-        Dim Sqlpar As New SqlParameter
         Sqlcmd = New SqlCommand("RPT_VentasGlobal_ActualizarEstatusRegistro")
 
         Try

@@ -796,7 +796,6 @@ Public Class ventas_globales
     Public Sub GastoReal()
         Dim dt_gstorl As SqlDataAdapter
         Dim dt_gstorl_tbl As DataTable
-        Dim Matriz() As String = Split(datepickerID.Text, "/")
         Dim gstorl As Decimal = 0.00
         Dim Query_GstoRl As String = Nothing
         Dim mesyr As String = Nothing
