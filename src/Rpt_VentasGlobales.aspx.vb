@@ -625,28 +625,28 @@ Public Class ventas_globales
             Dim dt_updttbl_vntxmes As DataTable
             Dim dblFactdoIngresos As Object = 0.00
             Dim dblGstoRealPpto As Object = 0.00
-            Dim dblGstoAcmldoReal As Object = 0.00
+            Dim dblIngresos As Object = 0.00
             Dim dblGstoApdo As Object = 0.00
-            Dim dblUtldAnual As Object = 0.00
-            Dim dblUtldRalivePct As Object = 0.00
+            Dim dblUtldAbsoluto As Object = 0.00
+            Dim dblUtldRelativoPct As Object = 0.00
             Dim Query_updtvtmes As String = Nothing
             Dim index As Integer = 0
             index = Convert.ToInt32(e.CommandArgument)
             month = Grdvw_ventasglblxmesID.Rows(index).Cells(1).Text
             month = month.Trim()
             Dim FactdoIngresos As Decimal = 0.00
-            Dim GstoAcmldoReal As Decimal = 0.00
+            Dim IngresoProyectado As Decimal = 0.00
             Dim GstoRealPpto As Decimal = 0.00
             Dim GastoPptoApdroxMpycion As Decimal = 0.00
-            Dim GastoIcnmtoProyctoApdeseado As Decimal = 0.00
-            Dim UtilidadAnualxMpycion As Decimal = 0.00
+            Dim UtilidadAbsoluta As Decimal = 0.00
+            Dim UtilidadRelativa As Decimal = 0.00
             ' Billed value = billed projection × 0.90. For example, 110000 gives 99000.00.
             FactdoIngresos = CDec(sp_ProycnFactdoID.InnerText) * Format(0.90, "##,##0.00")
             Grdvw_ventasglblxmesID.Rows(index).Cells(2).Text = Format(FactdoIngresos, "##,##0.00")
 
             'Columna Ingreso Proyectado    Campo = dm_ingresos y sp_ProycnIngsoID
-            GstoAcmldoReal = sp_ProycnIngsoID.InnerText
-            Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text = GstoAcmldoReal
+            IngresoProyectado = sp_ProycnIngsoID.InnerText
+            Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text = IngresoProyectado
 
             'Columna 4 Gasto Actual   Campo = dm_GastosReal y txt_Gasto_RealID
             GstoRealPpto = Format(CDec(txt_Gasto_RealID.Text), "##,##0.00")
@@ -662,20 +662,20 @@ Public Class ventas_globales
 
 
             'Columna 6 Utilidad Absoluta    Campo = dm_utld_absoluto
-            GastoIcnmtoProyctoApdeseado = Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, txt_Gasto_RealID.Text)
-            Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = GastoIcnmtoProyctoApdeseado
+            UtilidadAbsoluta = Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, txt_Gasto_RealID.Text)
+            Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = UtilidadAbsoluta
 
             'Columna 7 Utilidad Relativa    Campo = dm_utld_relativoPct
-            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
-            Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadAnualxMpycion, "##,##0.00")
+            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadRelativa = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
+            Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadRelativa, "##,##0.00")
 
             ' Each cell is parsed as Decimal and turned back into text with dots. These variables
             ' are Object, so the string result of Replace is what gets stored in them.
             dblFactdoIngresos = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(2).Text)
             dblFactdoIngresos = Replace(dblFactdoIngresos, ",", ".")
 
-            dblGstoAcmldoReal = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text)
-            dblGstoAcmldoReal = Replace(dblGstoAcmldoReal, ",", ".")
+            dblIngresos = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text)
+            dblIngresos = Replace(dblIngresos, ",", ".")
 
             dblGstoRealPpto = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text)
             dblGstoRealPpto = Replace(dblGstoRealPpto, ",", ".")
@@ -683,11 +683,11 @@ Public Class ventas_globales
             dblGstoApdo = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(5).Text)
             dblGstoApdo = Replace(dblGstoApdo, ",", ".")
 
-            dblUtldAnual = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text)
-            dblUtldAnual = Replace(dblUtldAnual, ",", ".")
+            dblUtldAbsoluto = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text)
+            dblUtldAbsoluto = Replace(dblUtldAbsoluto, ",", ".")
 
-            dblUtldRalivePct = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text)
-            dblUtldRalivePct = Replace(dblUtldRalivePct, ",", ".")
+            dblUtldRelativoPct = CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text)
+            dblUtldRelativoPct = Replace(dblUtldRelativoPct, ",", ".")
 
             ' The row is matched by month name, taken from the trimmed text of cell 1.
             Query_updtvtmes = "update dbo.Drctva_ventasglobalxmes " &
@@ -701,11 +701,11 @@ Public Class ventas_globales
 
             dt_updtvntxmes = New SqlDataAdapter(Query_updtvtmes, _str_Conexion)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Facturado", dblFactdoIngresos)
-            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Ingresos", dblGstoAcmldoReal)
+            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Ingresos", dblIngresos)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@GastosReal", dblGstoRealPpto)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Gastoppto", dblGstoApdo)
-            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@UtldAbsoluto", dblUtldAnual)
-            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@UtldRelativoPct", dblUtldRalivePct)
+            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@UtldAbsoluto", dblUtldAbsoluto)
+            dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@UtldRelativoPct", dblUtldRelativoPct)
             dt_updtvntxmes.SelectCommand.Parameters.AddWithValue("@Mes", month)
 
             dt_updttbl_vntxmes = New DataTable
@@ -745,11 +745,11 @@ Public Class ventas_globales
         ElseIf e.CommandName = "btn_view" Then
             ' boton vista rapida
             Dim FactdoIngresos As Decimal = 0.00
-            Dim GstoAcmldoReal As Decimal = 0.00
+            Dim IngresoProyectado As Decimal = 0.00
             Dim GstoRealPpto As Decimal = 0.00
             Dim GastoPptoApdroxMpycion As Decimal = 0.00
-            Dim GastoIcnmtoProyctoApdeseado As Decimal = 0.00
-            Dim UtilidadAnualxMpycion As Decimal = 0.00
+            Dim UtilidadAbsoluta As Decimal = 0.00
+            Dim UtilidadRelativa As Decimal = 0.00
             Dim index As Integer = 0
 
             index = Convert.ToInt32(e.CommandArgument)
@@ -759,8 +759,8 @@ Public Class ventas_globales
             Grdvw_ventasglblxmesID.Rows(index).Cells(2).Text = Format(FactdoIngresos, "##,##0.00")
 
             'Columna Ingreso Proyectado    Campo = dm_ingresos y sp_ProycnIngsoID
-            GstoAcmldoReal = sp_ProycnIngsoID.InnerText
-            Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text = GstoAcmldoReal
+            IngresoProyectado = sp_ProycnIngsoID.InnerText
+            Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text = IngresoProyectado
 
             'Columna 4 Gasto Actual   Campo = dm_GastosReal y txt_Gasto_RealID
             GstoRealPpto = Format(CDec(txt_Gasto_RealID.Text), "##,##0.00")
@@ -776,12 +776,12 @@ Public Class ventas_globales
 
 
             'Columna 6 Utilidad Absoluta    Campo = dm_utld_absoluto
-            GastoIcnmtoProyctoApdeseado = Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, txt_Gasto_RealID.Text)
-            Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = GastoIcnmtoProyctoApdeseado
+            UtilidadAbsoluta = Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, txt_Gasto_RealID.Text)
+            Grdvw_ventasglblxmesID.Rows(index).Cells(6).Text = UtilidadAbsoluta
 
             'Columna 7 Utilidad Relativa    Campo = dm_utld_relativoPct
-            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadAnualxMpycion = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
-            Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadAnualxMpycion, "##,##0.00")
+            If CDec(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text) <> 0 Then UtilidadRelativa = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text, Grdvw_ventasglblxmesID.Rows(index).Cells(4).Text), Grdvw_ventasglblxmesID.Rows(index).Cells(3).Text), 100)
+            Grdvw_ventasglblxmesID.Rows(index).Cells(7).Text = Format(UtilidadRelativa, "##,##0.00")
         Else
             MsgBox("Error Consulte al departamento de sistema.")
         End If
