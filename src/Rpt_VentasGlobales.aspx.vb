@@ -378,7 +378,7 @@ Public Class ventas_globales
     Public Sub LlenarGastos_VentasGlobalxMes()
         'inicio Gasto Acumulado Real
         Dim GstoAcmldoReal As Decimal = 0.00
-        Dim Ingreso_Deseado_Aanual As Decimal = 0.00
+        Dim GastoPrydo_Anual As Decimal = 0.00
         Dim UtlidadReal As Decimal = 0.00
         GstoAcmldoReal = Grdvw_Total_vntsglblxmesID.Rows(0).Cells(3).Text
         sp_GastoRlAcmldoID.InnerText = GstoAcmldoReal
@@ -392,9 +392,8 @@ Public Class ventas_globales
 
         'Utilidad de gasto proyectado al año
         Dim UtilidadPrydo_yr As Decimal = 0.00
-        ' The value named as desired annual income is read from the projected-expense input.
-        Ingreso_Deseado_Aanual = txt_GastoPrydo_yearID.Value
-        If CDec(sp_ingsopryanualID.InnerText) <> 0 Then UtilidadPrydo_yr = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, Ingreso_Deseado_Aanual), sp_ingsopryanualID.InnerText), 100)
+        GastoPrydo_Anual = txt_GastoPrydo_yearID.Value
+        If CDec(sp_ingsopryanualID.InnerText) <> 0 Then UtilidadPrydo_yr = Decimal.Multiply(Decimal.Divide(Decimal.Subtract(sp_ingsopryanualID.InnerText, GastoPrydo_Anual), sp_ingsopryanualID.InnerText), 100)
         sp_GastoPrydo_UtldID.InnerText = Format(UtilidadPrydo_yr, "##,##0.00")
         'fin Gasto proyectado al año
 
@@ -410,7 +409,7 @@ Public Class ventas_globales
         Dim Utilidad_IncProyctoApDeseado As Decimal = 0.00
         ' Aporte_Deseado keeps its initial 0, so this sum equals the value read from
         ' txt_GastoPrydo_yearID. CalculosGenerales reads the result from sp_GastoIncmtoxApbarID.
-        IncProyctoApDeseado = Decimal.Add(Ingreso_Deseado_Aanual, Aporte_Deseado)
+        IncProyctoApDeseado = Decimal.Add(GastoPrydo_Anual, Aporte_Deseado)
         sp_GastoIncmtoxApbarID.InnerText = IncProyctoApDeseado
 
         'Gasto Ingreso Proyectodo Aporte Deseado Utilidad
@@ -825,15 +824,15 @@ Public Class ventas_globales
     Public Sub Llenar_IngresoDeseadoAnual()
         Dim dt_igdsyears As SqlDataAdapter
         Dim dt_tbl_igdsyears As DataTable
-        Dim gstorl As Decimal = 0.00
-        Dim Query_GstoRl As String = Nothing
+        Dim ingreso_dsdo As Decimal = 0.00
+        Dim Query_igdsyears As String = Nothing
         Dim mesyr As String = Nothing
         mesyr = lst_rptMesID.SelectedItem.ToString
         mesyr = mesyr.Trim()
-        Query_GstoRl = "select dm_ingresodeseado_anual from dbo.Drctva_ventasglobalxmes " &
+        Query_igdsyears = "select dm_ingresodeseado_anual from dbo.Drctva_ventasglobalxmes " &
         "where str_Mes = @Mes"
 
-        dt_igdsyears = New SqlDataAdapter(Query_GstoRl, _str_Conexion)
+        dt_igdsyears = New SqlDataAdapter(Query_igdsyears, _str_Conexion)
         dt_igdsyears.SelectCommand.Parameters.AddWithValue("@Mes", mesyr)
         dt_tbl_igdsyears = New DataTable
 
@@ -842,10 +841,10 @@ Public Class ventas_globales
             If dt_tbl_igdsyears.Rows.Count > 0 Then
                 Dim rwqv As DataRow = dt_tbl_igdsyears.Rows(dt_tbl_igdsyears.Rows.Count - 1)
                 ' A NULL desired income is shown as 0.
-                gstorl = CDec(IIf(rwqv("dm_ingresodeseado_anual") Is DBNull.Value, 0.00, rwqv("dm_ingresodeseado_anual")))
-                txt_ingreso_dsdoyearID.Text = gstorl
+                ingreso_dsdo = CDec(IIf(rwqv("dm_ingresodeseado_anual") Is DBNull.Value, 0.00, rwqv("dm_ingresodeseado_anual")))
+                txt_ingreso_dsdoyearID.Text = ingreso_dsdo
             Else
-                txt_ingreso_dsdoyearID.Text = gstorl
+                txt_ingreso_dsdoyearID.Text = ingreso_dsdo
             End If
         Catch ex As Exception
             MsgBox("Error consultando el Ingreso Deseado del Año.")
