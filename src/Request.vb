@@ -221,7 +221,7 @@ Public Class Request
     ''' The month arrives as a string and goes to the query as a parameter, with the current year,
     ''' ordered by sale date.
     ''' </summary>
-    Public Function Grid_VentasxDia(ByVal int_mes As String) As DataTable
+    Public Function Grid_VentasxDia(ByVal str_mes As String) As DataTable
         Dim str_sqlQuery As String = Nothing, Sqld As SqlDataAdapter, Dt_Albvta, Dt_AlbvtaF As DataTable
 
         str_sqlQuery = "SELECT * FROM dbo.Drctva_ventasglobalxdia " &
