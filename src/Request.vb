@@ -229,7 +229,7 @@ Public Class Request
 
         Sqld = New SqlDataAdapter(str_sqlQuery, _str_Conexion)
         ' A missing month is sent as an empty string instead of NULL.
-        Sqld.SelectCommand.Parameters.AddWithValue("@mes", If(int_mes, ""))
+        Sqld.SelectCommand.Parameters.AddWithValue("@mes", If(str_mes, ""))
         Sqld.SelectCommand.Parameters.AddWithValue("@year", Now.Year)
         Dt_Albvta = New DataTable
 

@@ -328,7 +328,7 @@ Public Class ventas_globales
     ''' month and 1200000 per year.
     ''' </summary>
     Public Sub LlenarIngresos_VentasGlobalxMes()
-        Dim TotalRowsxGrid As Integer = 0
+        Dim MesesConIngreso As Integer = 0
         'Ingresos Proyectado Mensual
         Dim ProyMen As Decimal = 0.00
         Dim Query_ProyMen As String = Nothing
@@ -343,13 +343,13 @@ Public Class ventas_globales
             If dt_ProyMen.Rows.Count > 0 Then
                 ' The count query returns a single row, so this row is that one.
                 Dim rwqv As DataRow = dt_ProyMen.Rows(dt_ProyMen.Rows.Count - 1)
-                TotalRowsxGrid = CInt(rwqv("total"))
+                MesesConIngreso = CInt(rwqv("total"))
             End If
         Catch ex As Exception
 
         End Try
         ' Without a month with dm_ingresos > 0, the projections stay 0.
-        If TotalRowsxGrid > 0 Then ProyMen = Decimal.Divide(Decimal.Round(CDec(Grdvw_Total_vntsglblxmesID.Rows(0).Cells(2).Text), 2), TotalRowsxGrid)
+        If MesesConIngreso > 0 Then ProyMen = Decimal.Divide(Decimal.Round(CDec(Grdvw_Total_vntsglblxmesID.Rows(0).Cells(2).Text), 2), MesesConIngreso)
         ProyMen = Decimal.Round(ProyMen)
 
         'Ingresos Proyectado Anual
@@ -554,7 +554,7 @@ Public Class ventas_globales
         Dim Ingreso = txt_ingsodiaID.Value
         Dim Query_vntdiaBsqds As String = Nothing
         Dim Query_vntdiaUpdate As String = Nothing
-        Dim Valid_VentaDia As String = Nothing
+        Dim Query_vntdiaInsert As String = Nothing
         f = yr & "-" & month & "-" & day
         Query_vntdiaBsqds = "select dm_facturado, dm_ingreso from dbo.Drctva_ventasglobalxdia " &
         "where dt_fecha_venta = @Fecha"
@@ -586,16 +586,16 @@ Public Class ventas_globales
                     MsgBox("Error al Actualizar la venta del día.")
                 End Try
             Else
-                Valid_VentaDia = "insert into dbo.Drctva_ventasglobalxdia(dt_fecha_venta,dm_facturado,dm_ingreso) " &
+                Query_vntdiaInsert = "insert into dbo.Drctva_ventasglobalxdia(dt_fecha_venta,dm_facturado,dm_ingreso) " &
                 "values(@Fecha,@Facturado,@Ingreso)"
-                Dim dt_validateData = New SqlDataAdapter(Valid_VentaDia, _str_Conexion)
-                dt_validateData.SelectCommand.Parameters.AddWithValue("@Fecha", f)
-                dt_validateData.SelectCommand.Parameters.AddWithValue("@Facturado", Facturado)
-                dt_validateData.SelectCommand.Parameters.AddWithValue("@Ingreso", Ingreso)
-                Dim dt_table_validateData = New DataTable()
+                Dim dt_insrtvntdia = New SqlDataAdapter(Query_vntdiaInsert, _str_Conexion)
+                dt_insrtvntdia.SelectCommand.Parameters.AddWithValue("@Fecha", f)
+                dt_insrtvntdia.SelectCommand.Parameters.AddWithValue("@Facturado", Facturado)
+                dt_insrtvntdia.SelectCommand.Parameters.AddWithValue("@Ingreso", Ingreso)
+                Dim dt_table_insrtvntdia = New DataTable()
                 'Llenamos el grid
                 Try
-                    dt_validateData.Fill(dt_table_validateData)
+                    dt_insrtvntdia.Fill(dt_table_insrtvntdia)
                     LlenarGastos_VentasGlobalxMes()
                 Catch ex As Exception
                     MsgBox("Error Insertando la venta del día.")
@@ -932,29 +932,29 @@ Public Class ventas_globales
         Try
             dr_daycob.Fill(ds_cobdia)
 
-            Dim dblstring As New System.Text.StringBuilder()
-            Dim intstring As New System.Text.StringBuilder()
+            Dim dias_string As New System.Text.StringBuilder()
+            Dim ingresos_string As New System.Text.StringBuilder()
 
-            dblstring.Append("[")
-            intstring.Append("[")
+            dias_string.Append("[")
+            ingresos_string.Append("[")
 
             For Each row As DataRow In ds_cobdia.Tables(0).Rows
-                dblstring.Append(String.Format("'{0}',", row("fecha_day").ToString()))
+                dias_string.Append(String.Format("'{0}',", row("fecha_day").ToString()))
                 ' Commas become dots so amounts written with a decimal comma are still valid
                 ' numbers in the array text.
                 Dim dm_ingreso = Replace(row("dm_ingreso").ToString(), ",", ".")
-                intstring.Append(String.Format("{0},", dm_ingreso))
+                ingresos_string.Append(String.Format("{0},", dm_ingreso))
             Next
             ' Removes the trailing comma left by the loop, when it added any, before the bracket is
             ' closed: a month without income gives "[]" and "[]".
             If ds_cobdia.Tables(0).Rows.Count > 0 Then
-                intstring.Length -= 1
-                dblstring.Length -= 1
+                ingresos_string.Length -= 1
+                dias_string.Length -= 1
             End If
-            intstring.Append("]")
-            dblstring.Append("]")
-            lst_String.Add(dblstring.ToString())
-            lst_String.Add(intstring.ToString())
+            ingresos_string.Append("]")
+            dias_string.Append("]")
+            lst_String.Add(dias_string.ToString())
+            lst_String.Add(ingresos_string.ToString())
             Return lst_String
         Catch ex As Exception
             Return lst_String
