@@ -76,7 +76,7 @@ Public Class ventas_globales
     Public Sub LlenarVentasGblxMes()
         Dim dt_lstmes As DataTable = Nothing
         Dim MesNumber As Integer = 0
-        MesNumber = lst_rptMesID.SelectedValue.ToString()
+        MesNumber = lst_rptMesID.SelectedValue
         dt_lstmes = objRequest.ListarVentasGlblxMes()
         If dt_lstmes IsNot Nothing Then
             Try
@@ -177,10 +177,10 @@ Public Class ventas_globales
         Dim DayHabil As Integer = 0
         Dim Query_fndate As String = Nothing
 
-        days = DateTime.DaysInMonth(Now.Year, CInt(lst_rptMesID.SelectedValue.ToString()))
+        days = DateTime.DaysInMonth(Now.Year, CInt(lst_rptMesID.SelectedValue))
 
         For i = 1 To days
-            MonthDate = CDate(Now.Year & "." & lst_rptMesID.SelectedValue.ToString() & "." & i) ' formatear el index
+            MonthDate = CDate(Now.Year & "." & lst_rptMesID.SelectedValue & "." & i) ' formatear el index
 
             DayofWeek_Number = Weekday(MonthDate)
             If DayofWeek_Number = vbSunday Or DayofWeek_Number = vbSaturday Then ' si es domingo 1(vbsunday), si es sabado 7(vbSaturday)
@@ -224,7 +224,7 @@ Public Class ventas_globales
                             "where MONTH(dt_fecha_venta) = @Mes and YEAR(dt_fecha_venta) = @Year " &
                             "and (dm_facturado > 0.00 or dm_ingreso > 0.00) "
         da_cobrados = New SqlDataAdapter(query_cobrados, _str_Conexion)
-        da_cobrados.SelectCommand.Parameters.AddWithValue("@Mes", lst_rptMesID.SelectedValue.ToString)
+        da_cobrados.SelectCommand.Parameters.AddWithValue("@Mes", lst_rptMesID.SelectedValue)
         da_cobrados.SelectCommand.Parameters.AddWithValue("@Year", Now.Year)
         dt_cobrados = New DataTable
         Try
@@ -287,7 +287,7 @@ Public Class ventas_globales
         Dim TotalFact_ProyCon As Decimal = 0.00
         Dim TotalIngs_ProyCon As Decimal = 0.00
 
-        dtTotal_vtasglbMes = objRequest.Total_VentasGlobalxDia(lst_rptMesID.SelectedValue.ToString())
+        dtTotal_vtasglbMes = objRequest.Total_VentasGlobalxDia(lst_rptMesID.SelectedValue)
         If dtTotal_vtasglbMes IsNot Nothing Then
             Try
                 If dtTotal_vtasglbMes.Rows(0).Item(0).ToString <> "" Then
@@ -640,7 +640,7 @@ Public Class ventas_globales
             Dim UtilidadAbsoluta As Decimal = 0.00
             Dim UtilidadRelativa As Decimal = 0.00
             ' Billed value = billed projection × 0.90. For example, 110000 gives 99000.00.
-            FactdoIngresos = CDec(sp_ProycnFactdoID.InnerText) * Format(0.90, "##,##0.00")
+            FactdoIngresos = CDec(sp_ProycnFactdoID.InnerText) * 0.90
             Grdvw_ventasglblxmesID.Rows(index).Cells(2).Text = Format(FactdoIngresos, "##,##0.00")
 
             'Columna Ingreso Proyectado    Campo = dm_ingresos y sp_ProycnIngsoID
@@ -754,7 +754,7 @@ Public Class ventas_globales
             index = Convert.ToInt32(e.CommandArgument)
 
             'Columna Facturación/Ingresos   Campo = dm_facturado y sp_ProycnFactdoID
-            FactdoIngresos = CDec(sp_ProycnFactdoID.InnerText) * Format(0.90, "##,##0.00")
+            FactdoIngresos = CDec(sp_ProycnFactdoID.InnerText) * 0.90
             Grdvw_ventasglblxmesID.Rows(index).Cells(2).Text = Format(FactdoIngresos, "##,##0.00")
 
             'Columna Ingreso Proyectado    Campo = dm_ingresos y sp_ProycnIngsoID
@@ -893,7 +893,7 @@ Public Class ventas_globales
         Dim dt_ventasxdia As DataTable = Nothing
         Dim Mes As Integer = 0
         sp_MesDiarioIngsosID.InnerText = lst_rptMesID.SelectedItem.ToString
-        Mes = lst_rptMesID.SelectedValue.ToString()
+        Mes = lst_rptMesID.SelectedValue
         dt_ventasxdia = objRequest.Grid_VentasxDia(Mes)
         If dt_ventasxdia IsNot Nothing Then
             Try
