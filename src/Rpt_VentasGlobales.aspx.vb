@@ -185,24 +185,24 @@ Public Class ventas_globales
             DayofWeek_Number = Weekday(MonthDate)
             If DayofWeek_Number = vbSunday Or DayofWeek_Number = vbSaturday Then ' si es domingo 1(vbsunday), si es sabado 7(vbSaturday)
                 NoWorkDay = NoWorkDay + 1 ' obviamos los domingos y los sabados
+            Else
+                ' Only a weekday is looked up in the calendar: a weekend date is already counted.
+                'code no work day exceptions
+                Query_fndate = "select * from NOMDB.dbo.ViewCalendarioQV where Fecha = @Fecha"
+                Dim dt_fndate = New SqlDataAdapter(Query_fndate, _str_Conexion)
+                dt_fndate.SelectCommand.Parameters.AddWithValue("@Fecha", CStr(MonthDate))
+                Dim dt_table_fndate = New DataTable()
+
+                'Llenamos el grid
+                Try
+                    dt_fndate.Fill(dt_table_fndate)
+                    If dt_table_fndate.Rows.Count > 0 Then
+                        ' Entra al condicional si encuentra disponible datos en fecha de no laboral
+                        NoWorkDay = NoWorkDay + 1
+                    End If
+                Catch ex As Exception
+                End Try
             End If
-
-            'code no work day exceptions
-            Query_fndate = "select * from NOMDB.dbo.ViewCalendarioQV where Fecha = @Fecha"
-            Dim dt_fndate = New SqlDataAdapter(Query_fndate, _str_Conexion)
-            dt_fndate.SelectCommand.Parameters.AddWithValue("@Fecha", CStr(MonthDate))
-            Dim dt_table_fndate = New DataTable()
-
-            'Llenamos el grid
-            Try
-                dt_fndate.Fill(dt_table_fndate)
-                ' A calendar date on a weekend was already counted above.
-                If dt_table_fndate.Rows.Count > 0 And DayofWeek_Number <> vbSunday And DayofWeek_Number <> vbSaturday Then
-                    ' Entra al condicional si encuentra disponible datos en fecha de no laboral
-                    NoWorkDay = NoWorkDay + 1
-                End If
-            Catch ex As Exception
-            End Try
         Next
         'code no work day exceptions
         DayHabil = days - NoWorkDay
